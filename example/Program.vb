@@ -15,7 +15,7 @@ Module Program
         Next
 
         writer.InitializeMailSave(store & "Inbox")
-        writer.MailSave(store & "Inbox", "Hello", "bob@example.com", eml, now, attachment, "Mail body", 0, "cc@example.com", "")
+        writer.MailSave(store & "Inbox", "Hello", "bob@example.com", "Ann", now, attachment, "Mail body", 0, "cc@example.com", "")
         writer.DeInitializeMailSave()
         writer.ImportEml(store & "Inbox", eml)
         writer.CalendarSave(store & "Calendar", "Review", "", now, now, "", "Room 1", "", "Agenda", 0)

@@ -118,13 +118,12 @@ Public Class PstMailWriter
 
         Dim root_folder As Object = rdoSession.GetFolderFromPath(fname)
 
-        ' Each listed folder name maps to its own type code and is matched case-sensitively. Inbox
-        ' and Drafts both pass 16, and any other name falls to the final branch with 0. Every
-        ' branch swallows exceptions from Add, so a failed creation returns with no sign to the
-        ' caller.
+        ' Each listed folder name maps to its own type code and is matched case-sensitively. Any
+        ' other name falls to the final branch with 0. Every branch swallows exceptions from Add,
+        ' so a failed creation returns with no sign to the caller.
         If sFldrName = "Inbox" Then
             Try
-                Folder = root_folder.Folders.Add(sFldrName, 16)
+                Folder = root_folder.Folders.Add(sFldrName, 6)
                 Folder = Nothing
             Catch ex As Exception
                 Folder = Nothing
@@ -246,9 +245,8 @@ Public Class PstMailWriter
 
     ''' <summary>
     ''' Writes one message into the folder cached by InitializeMailSave, which must have been called
-    ''' first or dmail is Nothing. The item is first filled by importing sFromUserName as RFC 822
-    ''' content. Subject, CC, BCC, body, recipient, attachments and dates are set after the import,
-    ''' so these values replace the imported ones.
+    ''' first or dmail is Nothing. It sets the sender name, subject, CC, BCC, body, recipient,
+    ''' attachments and dates, then saves the item.
     ''' </summary>
     Public Function MailSave(ByRef FolderPath As String, ByRef sSubject As String, _
                         ByRef sReceipentsName As String, ByRef sFromUserName As String, _
@@ -274,12 +272,12 @@ Public Class PstMailWriter
 
         Message.Sent = True
         Message.UnRead = True
-        Message.Import(sFromUserName, Redemption.rdoSaveAsType.olRFC822)
+        Message.SenderName = sFromUserName
         Message.Subject = sSubject
         Message.CC = sCCName
         Message.BCC = sBCCName
-        ' sBodyType selects the body format: 0 is plain text, 1 is HTML, 2 is a fixed RTF file on
-        ' disk (sBody is then ignored), and any other value treats sBody as RTF text.
+        ' sBodyType selects the body format: 0 is plain text, 1 is HTML, 2 reads RTF from the file
+        ' named by sBody, and any other value treats sBody as RTF text.
         If sBodyType = 0 Then
             Message.Body = sBody
         ElseIf sBodyType = 1 Then
@@ -288,7 +286,7 @@ Public Class PstMailWriter
             ' Reads the whole file in binary mode. Space pre-sizes the string to the file length,
             ' and FileGet fills exactly that many characters, so the RTF arrives unchanged.
             nFileNum = FreeFile()
-            sFile = "C:\uni1.rtf"
+            sFile = sBody
             FileOpen(nFileNum, sFile, OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
             nLen = LOF(nFileNum)
             sLoad = Space(nLen)
@@ -801,7 +799,7 @@ Public Class PstMailWriter
 
         ' Worked case: param1 = "a" & st & st & "b" & st. First pass: st starts at 2, so "a" goes
         ' to ablist(0) and param1 keeps the text from position 12. Second pass: the string starts
-        ' with st, so ablist(1) = "blank" and the first ten characters are cut. Third pass stores
+        ' with st, so ablist(1) = "" and the first ten characters are cut. Third pass stores
         ' "b" in ablist(2); cnt ends at 3, and the next loop continues from there.
         cnt = 0
         Do While Len(param1) <> 0
@@ -810,7 +808,7 @@ Public Class PstMailWriter
             final1 = Mid(param1, 1, 10)
             If final1 = st Then
                 param1 = Mid(param1, 11, llen1)
-                ablist(cnt) = "blank"
+                ablist(cnt) = ""
             Else
                 ' Every field must end with st. With no separator left, lpos1 is 0 and Mid gets a
                 ' negative length, which throws.
@@ -828,7 +826,7 @@ Public Class PstMailWriter
             final1 = Mid(param2, 1, 10)
             If final1 = st Then
                 param2 = Mid(param2, 11, llen1)
-                ablist(cnt) = "blank"
+                ablist(cnt) = ""
             Else
                 final = Mid(param2, 1, lpos1 - 1)
                 param2 = Mid(param2, lpos1 + 10, llen1)
@@ -843,7 +841,7 @@ Public Class PstMailWriter
             final1 = Mid(param3, 1, 10)
             If final1 = st Then
                 param3 = Mid(param3, 11, llen1)
-                ablist(cnt) = "blank"
+                ablist(cnt) = ""
             Else
                 final = Mid(param3, 1, lpos1 - 1)
                 param3 = Mid(param3, lpos1 + 10, llen1)
@@ -862,7 +860,7 @@ Public Class PstMailWriter
             final1 = Mid(param4, 1, 10)
             If final1 = st Then
                 param4 = Mid(param4, 11, llen1)
-                ablist(cnt) = "blank"
+                ablist(cnt) = ""
             Else
                 If lpos1 = 0 Then
                     final = param4
@@ -882,7 +880,7 @@ Public Class PstMailWriter
             final1 = Mid(param5, 1, 10)
             If final1 = st Then
                 param5 = Mid(param5, 11, llen1)
-                ablist(cnt) = "blank"
+                ablist(cnt) = ""
             Else
                 final = Mid(param5, 1, lpos1 - 1)
                 param5 = Mid(param5, lpos1 + 10, llen1)
@@ -891,9 +889,9 @@ Public Class PstMailWriter
             cnt = cnt + 1
         Loop
 
-        ' Only index 0 is checked for the "blank" marker; every other field is assigned as parsed,
-        ' marker included.
-        If ablist(0) = "blank" Then
+        ' An empty field leaves ablist empty; only index 0 is skipped then, every other field is
+        ' assigned as parsed.
+        If ablist(0) = "" Then
         Else
             With Content
                 .Picture = ablist(0)
@@ -957,9 +955,8 @@ Public Class PstMailWriter
             .Language = ablist(47)
             .BusinessTelephoneNumber = ablist(48)
             .BusinessFaxNumber = ablist(49)
-            ' With sBodyType 1, the unseparated tail left in param4 becomes the RTF body. With 0,
-            ' Body is first set from ablist(11). In both cases Body is then set again from
-            ' ablist(50).
+            ' With sBodyType 1, the unseparated tail left in param4 becomes the RTF body. Otherwise
+            ' Body is set from ablist(50), with 0 after a first value from ablist(11).
             If sBodyType = 1 Then
                 .RTFBody = param4
             End If
@@ -967,7 +964,9 @@ Public Class PstMailWriter
                 .Body = ablist(11)
             End If
 
-            .Body = ablist(50)            'notes
+            If sBodyType <> 1 Then
+                .Body = ablist(50)            'notes
+            End If
             ' BusinessAddress was already set from index 12; this later value from index 51 is the
             ' one kept.
             .BusinessAddress = ablist(51)

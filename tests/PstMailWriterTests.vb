@@ -50,7 +50,7 @@ Public Class PstMailWriterTests
     Public Sub FolderCreateRecordsTheTypeCodeOfEachName()
         writer.FolderCreate("\\Test Store\Archive")
         Dim text = File.ReadAllText(storeFile)
-        Assert.Contains("Folder: \\Test Store\Inbox (type 16)", text)
+        Assert.Contains("Folder: \\Test Store\Inbox (type 6)", text)
         Assert.Contains("Folder: \\Test Store\Calendar (type 9)", text)
         Assert.Contains("Folder: \\Test Store\Archive (type 0)", text)
     End Sub
@@ -62,14 +62,12 @@ Public Class PstMailWriterTests
 
     <Fact>
     Public Sub MailSaveWritesEachMessageOfTheBatch()
-        Dim eml = Me.Eml()
-        Directory.CreateDirectory("C:")
-        File.WriteAllText("C:\uni1.rtf", "{\rtf1 from file}")
+        Dim rtf = TempFile("body.rtf", "{\rtf1 from file}")
         Dim attachments = TempFile("a.txt", "abc") & ";" & TempFile("b.txt", "de")
         writer.InitializeMailSave("\\Test Store\Inbox")
         For bodyType As Short = 0 To 3
-            writer.MailSave("", "Subject " & bodyType, "bob@example.com", eml, "2026-12-02 10:30:00",
-                            attachments, "text " & bodyType, bodyType, "cc@example.com", "bcc@example.com")
+            writer.MailSave("", "Subject " & bodyType, "bob@example.com", "Ann", "2026-12-02 10:30:00",
+                            attachments, If(bodyType = 2, rtf, "text " & bodyType), bodyType, "cc@example.com", "bcc@example.com")
         Next
         writer.DeInitializeMailSave()
         Dim saved = Items()
@@ -193,20 +191,21 @@ Public Class PstMailWriterTests
     End Sub
 
     <Fact>
-    Public Sub AddContactMarksBlanksAndKeepsTheLaterFields()
+    Public Sub AddContactLeavesBlanksEmptyAndKeepsTheLaterFields()
         Dim blanks = Function(count As Integer) String.Concat(Enumerable.Repeat(Separator, count))
         writer.Add_Contact("\\Test Store\Contacts", blanks(9) & Fields("Early"), blanks(51) & Fields("Late"), "", "{\rtf1 tail}", "", 1)
         Dim saved = Items().Single()
         Assert.DoesNotContain(saved, Function(line) line.StartsWith("Picture:"))
-        Assert.Contains("OrganizationalIDNumber: blank", saved)
+        Assert.Contains("OrganizationalIDNumber: ", saved)
         Assert.Contains("FirstName: Late", saved)
         Assert.Contains("RTFBody: {\rtf1 tail}", saved)
+        Assert.DoesNotContain(saved, Function(line) line.StartsWith("Body:"))
     End Sub
 
     <Fact>
     Public Sub UnparsableDateReachesTheCallerAndLeavesTheItemUnsaved()
         writer.InitializeMailSave("\\Test Store\Inbox")
-        Assert.Throws(Of InvalidCastException)(Sub() writer.MailSave("", "s", "bob", Eml(), "not a date", "", "b", 0, "", ""))
+        Assert.Throws(Of InvalidCastException)(Sub() writer.MailSave("", "s", "bob", "Ann", "not a date", "", "b", 0, "", ""))
         Assert.Throws(Of InvalidCastException)(Sub() writer.Add_task_advance_attachment("\\Test Store\Tasks", "not a date", "", "b", "", "s", 0))
         Assert.Empty(Items())
     End Sub

@@ -57,9 +57,8 @@ Public Class PstMailWriter
     Function OutlookStart()
         Try
 
-            Dim DllDir = Space(255)
             ' The 64-bit DLL is looked for in the Windows system directory returned here.
-            DllDir = System.Environment.SystemDirectory
+            Dim DllDir = System.Environment.SystemDirectory
 
             RedemptionLoader.DllLocation64Bit = DllDir + "\\Redemption64.dll" '<- change this, if needed
             RedemptionLoader.DllLocation32Bit = "c:\\Redemption.dll"

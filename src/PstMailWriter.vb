@@ -259,7 +259,6 @@ Public Class PstMailWriter
         Dim sAttachList As Object
         Dim nSemicolon As Int16
         Dim nFileNum As Object
-        Dim sFile As Object
         Dim nLen As Object
 
         Dim Message As Redemption.RDOMail
@@ -285,8 +284,7 @@ Public Class PstMailWriter
             ' Reads the whole file in binary mode. Space pre-sizes the string to the file length,
             ' and FileGet fills exactly that many characters, so the RTF arrives unchanged.
             nFileNum = FreeFile()
-            sFile = sBody
-            FileOpen(nFileNum, sFile, OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
+            FileOpen(nFileNum, sBody, OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
             nLen = LOF(nFileNum)
             sLoad = Space(nLen)
             FileGet(nFileNum, sLoad)

@@ -384,9 +384,7 @@ Public Class PstMailWriter
 
         Try
             Dim root_folder As RDOFolder
-            Dim fname As String
-            fname = FolderPath
-            root_folder = rdoSession.GetFolderFromPath(fname)
+            root_folder = rdoSession.GetFolderFromPath(FolderPath)
             Dim Message As Redemption.RDOMail
             Message = root_folder.Items.Add(0)
             Message.Sent = True

@@ -256,7 +256,6 @@ Public Class PstMailWriter
         Dim sLoad As String
         Dim ipos As Int16
         Dim lenAttachment As Int16
-        Dim sAttachList As Object
         Dim nSemicolon As Int16
         Dim nFileNum As Object
         Dim nLen As Object
@@ -305,16 +304,15 @@ Public Class PstMailWriter
         ' extra entry, and a one-character list never enters the loop because ipos must be below
         ' the length.
         ipos = 1
-        sAttachList = sAttachment
-        lenAttachment = Len(sAttachList)
+        lenAttachment = Len(sAttachment)
         While ipos < lenAttachment
-            nSemicolon = InStr(ipos, sAttachList, ";")
+            nSemicolon = InStr(ipos, sAttachment, ";")
             If nSemicolon <> 0 Then
-                sAttach = Mid(sAttachList, ipos, nSemicolon - ipos)
+                sAttach = Mid(sAttachment, ipos, nSemicolon - ipos)
                 ipos = nSemicolon + 1
                 Message.Attachments.Add(sAttach)
             Else
-                sAttach = Mid(sAttachList, ipos)
+                sAttach = Mid(sAttachment, ipos)
                 ipos = lenAttachment
                 Message.Attachments.Add(sAttach)
             End If
@@ -534,21 +532,19 @@ Public Class PstMailWriter
         Dim sAttach As Object
         Dim ipos As Int16
         Dim lenAttachment As Int16
-        Dim sAttachList As Object
         Dim nSemicolon As Int16
         ipos = 1
-        sAttachList = sAttachment
-        lenAttachment = Len(sAttachList)
+        lenAttachment = Len(sAttachment)
         ' Same split as MailSave: each segment before a ';', and the remainder after the last one,
         ' becomes one attachment.
         While ipos < lenAttachment
-            nSemicolon = InStr(ipos, sAttachList, ";")
+            nSemicolon = InStr(ipos, sAttachment, ";")
             If nSemicolon <> 0 Then
-                sAttach = Mid(sAttachList, ipos, nSemicolon - ipos)
+                sAttach = Mid(sAttachment, ipos, nSemicolon - ipos)
                 ipos = nSemicolon + 1
                 Contact.Attachments.Add(sAttach)
             Else
-                sAttach = Mid(sAttachList, ipos)
+                sAttach = Mid(sAttachment, ipos)
                 ipos = lenAttachment
                 Contact.Attachments.Add(sAttach)
             End If
@@ -723,19 +719,17 @@ Public Class PstMailWriter
         Dim sAttach As Object
         Dim ipos As Int16
         Dim lenAttachment As Int16
-        Dim sAttachList As Object
         Dim nSemicolon As Int16
         ipos = 1
-        sAttachList = sAttachment
-        lenAttachment = Len(sAttachList)
+        lenAttachment = Len(sAttachment)
         While ipos < lenAttachment
-            nSemicolon = InStr(ipos, sAttachList, ";")
+            nSemicolon = InStr(ipos, sAttachment, ";")
             If nSemicolon <> 0 Then
-                sAttach = Mid(sAttachList, ipos, nSemicolon - ipos)
+                sAttach = Mid(sAttachment, ipos, nSemicolon - ipos)
                 ipos = nSemicolon + 1
                 Contact.Attachments.Add(sAttach)
             Else
-                sAttach = Mid(sAttachList, ipos)
+                sAttach = Mid(sAttachment, ipos)
                 ipos = lenAttachment
                 Contact.Attachments.Add(sAttach)
             End If

@@ -42,8 +42,6 @@ Public Class PstMailWriter
     ''' state, so a new instance still needs OutlookStart.
     ''' </summary>
     Public Sub New()
-        MyBase.New()
-
     End Sub
 
 #End Region

@@ -876,8 +876,8 @@ Public Class PstMailWriter
             cnt = cnt + 1
         Loop
 
-        ' An empty field leaves ablist empty; only index 0 is skipped then, every other field is
-        ' assigned as parsed.
+        ' An empty field is stored as "". Only index 0 is skipped when empty; every other field is
+        ' assigned as parsed, empty ones included.
         If ablist(0) = "" Then
         Else
             With Content
